@@ -1,4 +1,5 @@
 Imports Microsoft.Practices.EnterpriseLibrary.Data
+Imports Database = Microsoft.Practices.EnterpriseLibrary.Data.Database
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Oracle
 Imports System.Reflection
