@@ -1028,7 +1028,7 @@ Public Class AdDataAccessComponent
             dr = dt.NewRow()
             For prIndex As Integer = 0 To propertyInfos.Length - 1 Step 1
                 Dim propertyInfo As PropertyInfo = propertyInfos(prIndex)
-                dr(propertyInfo.Name) = propertyInfo.GetValue(entity, Nothing)
+                dr(propertyInfo.Name) = If(propertyInfo.GetValue(entity, Nothing), DBNull.Value)
             Next
             dt.Rows.Add(dr)
         Next
