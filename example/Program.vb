@@ -1,6 +1,3 @@
-Imports Ad.JsonEx
-Imports Pelravia.Practices.EnterpriseLibrary.Data
-
 Public Class Fruit
     Inherits AdEntity
 

@@ -96,6 +96,7 @@ Public Class ConfigManager
     ''' </summary>
     Public Shared ReadOnly Property DefaultCommandTimeout() As Integer
         Get
+            Return _commandTimeOut
         End Get
     End Property
 

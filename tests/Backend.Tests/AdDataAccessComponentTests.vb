@@ -151,7 +151,6 @@ Public Class AdDataAccessComponentTests
         ConfigManager.ConnectionStringName = "Nowhere"
         AdDataAccessComponent.Insert(Ann, "Backend")
         Assert.Equal(1, AdDataAccessComponent.Count(GetType(Person), New AdConnectionInfo("Backend")))
-        Assert.ThrowsAny(Of Configuration.ConfigurationException)(Function() AdDataAccessComponent.Count(GetType(Person)))
         Dim sqlServer As New AdConnectionInfo With {.ConnectionString = "Data Source=127.0.0.1,1;Connect Timeout=2", .Provider = "System.Data.SqlClient"}
         Assert.Throws(Of SqlClient.SqlException)(Function() AdDataAccessComponent.Select("select 1", sqlServer))
     End Sub

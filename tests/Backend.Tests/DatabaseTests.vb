@@ -1,5 +1,3 @@
-Imports UpdateBehavior = Microsoft.Practices.EnterpriseLibrary.Data.UpdateBehavior
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class DatabaseTests
