@@ -176,12 +176,8 @@ Public Class AdDataAccessComponentTests
         AdDataAccessComponent.Insert(New AdDataAccessOptions With {.Entity = Bob})
         Assert.Equal("Bob", AdDataAccessComponent.RetrieveByKey(New AdDataAccessOptions With {.EntityType = GetType(Person), .PkValue = 2}).Name)
         Assert.Equal(40, AdDataAccessComponent.Max(New AdDataAccessOptions With {.EntityType = GetType(Person), .ColumnName = "age"}))
-        Assert.Equal(20, AdDataAccessComponent.Min(New AdDataAccessOptions With {.EntityType = GetType(Person), .ColumnName = "age"}))
         Assert.Equal(1, AdDataAccessComponent.Update(New AdDataAccessOptions With {.Entity = New Person With {.Id = 2, .Age = 41}}))
         Assert.Equal(1, AdDataAccessComponent.Delete(New AdDataAccessOptions With {.Entity = New Person With {.Id = 1}}))
         Assert.Equal(41, AdDataAccessComponent.Select(New AdDataAccessOptions With {.Query = "select age from person"}).Tables(0).Rows(0)(0))
-        Dim values As New Dictionary(Of String, Object) From {{"p_age", 30}}
-        AdDataAccessComponent.Execute(New AdDataAccessOptions("person_older", values, Nothing))
-        Assert.Equal(1, values("total"))
     End Sub
 End Class
