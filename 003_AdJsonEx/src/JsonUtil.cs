@@ -192,7 +192,7 @@ namespace Ad.JsonEx
 							{ }
 							else
 							{
-								value = DateTime.Parse(value).ToString("dd/MMM/yyyy hh:mm:ss");
+								value = DateTime.Parse(value).ToString("dd/MMM/yyyy HH:mm:ss");
 							}
 						}
 
@@ -249,7 +249,7 @@ namespace Ad.JsonEx
 					// DBNull dates take the else branch and stay DBNull in the string column.
 					if (column.DataType.Name == "DateTime" && dr[column.ColumnName] != DBNull.Value)
 					{
-						string value = DateTime.Parse(dr[column.ColumnName].ToString()).ToString("dd/MMM/yyyy hh:mm:ss");
+						string value = DateTime.Parse(dr[column.ColumnName].ToString()).ToString("dd/MMM/yyyy HH:mm:ss");
 						row[column.ColumnName] = value;
 					}
 					else

@@ -61,7 +61,7 @@ public class JsonUtilTests
     [Fact]
     public void ToJsonStringWritesTablesAndSetsWithFormattedDates()
     {
-        string rows = "{'rows':[{'name':'" + AnnJson + "','born':'02/Jan/2020 01:04:05','score':'1'},{'name':'Bob','born':'','score':''}]}";
+        string rows = "{'rows':[{'name':'" + AnnJson + "','born':'02/Jan/2020 13:04:05','score':'1'},{'name':'Bob','born':'','score':''}]}";
         Assert.Equal(rows, JsonUtil.ToJSONString(People()));
         Assert.Equal("{'people':" + rows + "}", JsonUtil.ToJSONString(InASet(People())));
         Assert.Equal("{'rows':[]}", JsonUtil.ToJSONString(new DataTable()));
@@ -71,7 +71,7 @@ public class JsonUtilTests
     [Fact]
     public void ToStringKeepsValueTypesAndWritesDbNullAsNull()
     {
-        string json = "{\"people\":{\"rows\":[{\"name\":\"" + AnnJson + "\",\"born\":\"02/Jan/2020 01:04:05\",\"score\":1},{\"name\":\"Bob\",\"born\":null,\"score\":null}]}}";
+        string json = "{\"people\":{\"rows\":[{\"name\":\"" + AnnJson + "\",\"born\":\"02/Jan/2020 13:04:05\",\"score\":1},{\"name\":\"Bob\",\"born\":null,\"score\":null}]}}";
         Assert.Equal(json, JsonUtil.ToString(InASet(People())));
         DataTable dt = People();
         Assert.Equal(json, JsonUtil.ToString(dt));
