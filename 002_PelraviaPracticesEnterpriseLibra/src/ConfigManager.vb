@@ -84,7 +84,7 @@ Public Class ConfigManager
     ''' <value>Command Time Out</value>
     Public Shared Property CommandTimeOut() As Integer
         Get
-            Return DefaultCommandTimeout
+            Return _commandTimeOut
         End Get
         Set(ByVal Value As Integer)
             _commandTimeOut = Value
@@ -96,7 +96,6 @@ Public Class ConfigManager
     ''' </summary>
     Public Shared ReadOnly Property DefaultCommandTimeout() As Integer
         Get
-            Return _commandTimeOut
         End Get
     End Property
 

@@ -45,7 +45,7 @@ Public Class ConfigManagerTests
         ConfigManager.ConnectionStringName = "Backend"
         AdDataAccessComponent.ExecuteNonQuery(New AdDataAccessOptions With {.Query =
             "create or replace function cm_sleep(p_seconds float8) returns int as 'select 1 from pg_sleep(p_seconds)' language sql"})
-        Dim sleep = New Dictionary(Of String, Object) From {{"p_seconds", 1.5}}
+        Dim sleep = New Dictionary(Of String, Object) From {{"p_seconds", 3.0}}
         ConfigManager.CommandTimeOut = 1
         Assert.ThrowsAny(Of Exception)(Function() AdDataAccessComponent.Execute("cm_sleep", sleep))
         ConfigManager.CommandTimeOut = 5
