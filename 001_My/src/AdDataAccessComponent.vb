@@ -129,7 +129,7 @@ Public Class AdDataAccessComponent
         Dim useNsName As Boolean = False
         Dim sequenceName As String = Nothing
         If db.GetType().Name = "OracleDatabase" Then
-            sequenceName = IsSequenceExists(entity.GetType().Name)
+            sequenceName = IsSequenceExists(entity.GetType().Name, connectionInfo)
         End If
         'get column information of the entity via propertiesinfo.
         For Each propertyInfo As PropertyInfo In propertyInfos
@@ -226,7 +226,7 @@ Public Class AdDataAccessComponent
         Dim useNsName As Boolean = False
         Dim sequenceName As String = Nothing
         If db.GetType().Name = "OracleDatabase" Then
-            sequenceName = IsSequenceExists(options.Entity.GetType().Name)
+            sequenceName = IsSequenceExists(options.Entity.GetType().Name, options.ConnectionInfo)
         End If
         'get column information of the entity via propertiesinfo.
         For Each propertyInfo As PropertyInfo In propertyInfos
@@ -367,6 +367,8 @@ Public Class AdDataAccessComponent
             End If
 
         Next
+        'every column left alone: there is nothing to update.
+        If strSysComm.Length = 0 Then Return 0
 
         If String.IsNullOrEmpty(criteria) Then
             strSysComm.AppendFormat("  where {0} = {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
@@ -445,6 +447,8 @@ Public Class AdDataAccessComponent
             End If
 
         Next
+        'every column left alone: there is nothing to update.
+        If strSysComm.Length = 0 Then Return 0
 
         If String.IsNullOrEmpty(options.Criteria) Then
             strSysComm.AppendFormat("  where {0} = {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
@@ -600,7 +604,11 @@ Public Class AdDataAccessComponent
 
         Dim dr As IDataReader = Nothing
         Try
-            dr = db.ExecuteReader(CommandType.Text, query)
+            If options.Transaction Is Nothing Then
+                dr = db.ExecuteReader(CommandType.Text, query)
+            Else
+                dr = db.ExecuteReader(options.Transaction, CommandType.Text, query)
+            End If
             Dim dt As New DataTable
             dt.Load(dr)
             Return dt
@@ -733,7 +741,11 @@ Public Class AdDataAccessComponent
 
         'execute sql statement
         Try
-            Return db.ExecuteScalar(command)
+            If options.Transaction Is Nothing Then
+                Return db.ExecuteScalar(command)
+            Else
+                Return db.ExecuteScalar(command, options.Transaction)
+            End If
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -770,7 +782,14 @@ Public Class AdDataAccessComponent
 
         'execute sql statement
         Try
-            Return db.ExecuteScalar(command)
+            Dim value As Object
+            If options.Transaction Is Nothing Then
+                value = db.ExecuteScalar(command)
+            Else
+                value = db.ExecuteScalar(command, options.Transaction)
+            End If
+            'no matching row gives database null.
+            Return If(IsDBNull(value), 0, value)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -811,7 +830,14 @@ Public Class AdDataAccessComponent
 
         'execute sql statement
         Try
-            Return db.ExecuteScalar(command)
+            Dim value As Object
+            If options.Transaction Is Nothing Then
+                value = db.ExecuteScalar(command)
+            Else
+                value = db.ExecuteScalar(command, options.Transaction)
+            End If
+            'no matching row gives database null.
+            Return If(IsDBNull(value), 0, value)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -1115,11 +1141,11 @@ Public Class AdDataAccessComponent
             Return ":" & paramName
         End If
     End Function
-    Private Shared Function IsSequenceExists(ByVal tableName As String) As String
+    Private Shared Function IsSequenceExists(ByVal tableName As String, ByVal connectionInfo As AdConnectionInfo) As String
         Dim seqName As String = tableName + "_seq"
         seqName = seqName.ToUpper()
         Dim strSQL As String = String.Format("select sequence_name from user_sequences where sequence_name = '{0}'", seqName)
-        Dim ds As DataSet = [Select](strSQL)
+        Dim ds As DataSet = [Select](strSQL, connectionInfo)
         If ds.Tables(0).Rows.Count > 0 Then
             Return ds.Tables(0).Rows(0)("sequence_name").ToString()
         End If
@@ -1245,9 +1271,11 @@ Public Class AdDataAccessComponent
             Dim command As DbCommand = db.GetStoredProcCommand(storedProcedureName)
 
             db.DiscoverParameters(command)
+            'on SQL Server the discovered return value comes first and takes no value.
+            Dim startIndex As Integer = If(db.GetType().Name = "SqlDatabase", 1, 0)
             Dim dbParameter As DbParameter
             For index As Integer = 0 To values.Length - 1 Step 1
-                dbParameter = command.Parameters(index)
+                dbParameter = command.Parameters(index + startIndex)
                 db.SetParameterValue(command, dbParameter.ParameterName, values(index))
             Next
             Dim dataSet As DataSet
@@ -1257,7 +1285,7 @@ Public Class AdDataAccessComponent
                 dataSet = db.ExecuteDataSet(command, transaction)
             End If
             For index As Integer = 0 To values.Length - 1 Step 1
-                dbParameter = command.Parameters(index)
+                dbParameter = command.Parameters(index + startIndex)
                 If dbParameter.Direction = ParameterDirection.InputOutput OrElse _
                             dbParameter.Direction = ParameterDirection.Output Then
                 ElseIf dbParameter.Direction = ParameterDirection.ReturnValue Then

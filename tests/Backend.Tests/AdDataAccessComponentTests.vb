@@ -110,6 +110,8 @@ Public Class AdDataAccessComponentTests
         Assert.Equal(1, AdDataAccessComponent.Count(GetType(Person), "age > 30"))
         Assert.Equal(40, AdDataAccessComponent.Max(GetType(Person), "age"))
         Assert.Equal(20, AdDataAccessComponent.Min(GetType(Person), "age"))
+        Assert.Equal(0, AdDataAccessComponent.Max(GetType(Person), "age", "age > 100"))
+        Assert.Equal(0, AdDataAccessComponent.Min(GetType(Person), "age", "age > 100"))
         Assert.Equal(3, AdDataAccessComponent.MaxPrimaryKeyValue(GetType(Person)))
     End Sub
 
