@@ -286,10 +286,10 @@ namespace Ad.JsonEx
 					rows.Add(dicrow);
 				}
 
-				Hashtable ot = new Hashtable();
-				ot.Add("rows", rows);
+				Hashtable tableResult = new Hashtable();
+				tableResult.Add("rows", rows);
 				// Hashtable.Add throws if two tables give the same lower-cased name.
-				dsResult.Add(newdt.TableName.ToLower(), ot);
+				dsResult.Add(newdt.TableName.ToLower(), tableResult);
 
 			}
 

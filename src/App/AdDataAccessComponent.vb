@@ -126,17 +126,17 @@ Public Class AdDataAccessComponent
         'build column list and value list.
         Dim columnList As New StringBuilder
         Dim valueList As New StringBuilder
-        Dim useNsName As Boolean = False
+        Dim hasAutoIncrement As Boolean = False
         Dim sequenceName As String = Nothing
         If db.GetType().Name = "OracleDatabase" Then
-            sequenceName = IsSequenceExists(entity.GetType().Name, connectionInfo)
+            sequenceName = GetSequenceName(entity.GetType().Name, connectionInfo)
         End If
         'get column information of the entity via propertiesinfo.
         For Each propertyInfo As PropertyInfo In propertyInfos
             columnInfoAttribute = propertyInfo.GetCustomAttributes(True)(0)
             'if column is autoincrement, skip.
             If columnInfoAttribute.IsAutoIncrement Then
-                useNsName = True
+                hasAutoIncrement = True
                 Continue For
             Else
                 columnList.AppendFormat("{0},", QuoteName(propertyInfo.Name, db))
@@ -168,7 +168,7 @@ Public Class AdDataAccessComponent
         End If
         columnList = Nothing
         valueList = Nothing
-        If db.GetType().Name = "SqlDatabase" AndAlso useNsName Then
+        If db.GetType().Name = "SqlDatabase" AndAlso hasAutoIncrement Then
             strSysComm.Append(" select scope_identity()")
         End If
         'Retrieve table access command 
@@ -223,17 +223,17 @@ Public Class AdDataAccessComponent
         'build column list and value list.
         Dim columnList As New StringBuilder
         Dim valueList As New StringBuilder
-        Dim useNsName As Boolean = False
+        Dim hasAutoIncrement As Boolean = False
         Dim sequenceName As String = Nothing
         If db.GetType().Name = "OracleDatabase" Then
-            sequenceName = IsSequenceExists(options.Entity.GetType().Name, options.ConnectionInfo)
+            sequenceName = GetSequenceName(options.Entity.GetType().Name, options.ConnectionInfo)
         End If
         'get column information of the entity via propertiesinfo.
         For Each propertyInfo As PropertyInfo In propertyInfos
             columnInfoAttribute = propertyInfo.GetCustomAttributes(True)(0)
             'if column is autoincrement, skip.
             If columnInfoAttribute.IsAutoIncrement Then
-                useNsName = True
+                hasAutoIncrement = True
                 Continue For
             Else
                 columnList.AppendFormat("{0},", QuoteName(propertyInfo.Name, db))
@@ -265,7 +265,7 @@ Public Class AdDataAccessComponent
         End If
         columnList = Nothing
         valueList = Nothing
-        If db.GetType().Name = "SqlDatabase" AndAlso useNsName Then
+        If db.GetType().Name = "SqlDatabase" AndAlso hasAutoIncrement Then
             strSysComm.Append(" select scope_identity()")
         End If
         'Retrieve table access command 
@@ -1141,7 +1141,7 @@ Public Class AdDataAccessComponent
             Return ":" & paramName
         End If
     End Function
-    Private Shared Function IsSequenceExists(ByVal tableName As String, ByVal connectionInfo As AdConnectionInfo) As String
+    Private Shared Function GetSequenceName(ByVal tableName As String, ByVal connectionInfo As AdConnectionInfo) As String
         Dim seqName As String = tableName + "_seq"
         seqName = seqName.ToUpper()
         Dim strSQL As String = String.Format("select sequence_name from user_sequences where sequence_name = '{0}'", seqName)

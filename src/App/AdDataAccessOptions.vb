@@ -14,7 +14,7 @@ Public Class AdDataAccessOptions
     Private _criteria As String
     Private _pkValue As Integer
     Private _Query As String
-    Private _entiryTYpe As Type
+    Private _entityType As Type
     Private _columnName As String
     Private _sqlConnection As System.Data.SqlClient.SqlConnection
 #End Region
@@ -121,10 +121,10 @@ Public Class AdDataAccessOptions
 
     Public Property EntityType As Type
         Get
-            Return _entiryTYpe
+            Return _entityType
         End Get
         Set(value As Type)
-            _entiryTYpe = value
+            _entityType = value
         End Set
     End Property
 

@@ -9,11 +9,11 @@ Public class DbExceptionTranslator
 	Public Shared Function Translate(ByVal ex as SqlException) As exception
 		Dim customEx as exception = Nothing
 		'determine if one of our custom business logic exceptions
-		For Each error1 As SqlError In ex.Errors
+		For Each sqlError As SqlError In ex.Errors
 			' Error numbers at or above 50000 count as custom errors, and when several are
 			' present, the last one's message is used.
-			If error1.Number >= 50000 Then
-				customEx = New DatabaseException(error1.Message, ex)
+			If sqlError.Number >= 50000 Then
+				customEx = New DatabaseException(sqlError.Message, ex)
 			End If
 		Next
 
