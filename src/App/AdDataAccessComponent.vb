@@ -152,28 +152,28 @@ Public Class AdDataAccessComponent
         valueList.Remove(valueList.Length - 1, 1)
 
         'build sql command.
-        Dim strSysComm As New StringBuilder
-        strSysComm.AppendFormat("insert into {0}(", QuoteName(entity.GetType().Name, db))
-        strSysComm.Append(columnList.ToString())
-        strSysComm.Append(") values(")
-        strSysComm.Append(valueList.ToString())
-        strSysComm.Append(")")
+        Dim commandText As New StringBuilder
+        commandText.AppendFormat("insert into {0}(", QuoteName(entity.GetType().Name, db))
+        commandText.Append(columnList.ToString())
+        commandText.Append(") values(")
+        commandText.Append(valueList.ToString())
+        commandText.Append(")")
 
 
         If Not String.IsNullOrEmpty(sequenceName) Then
-            strSysComm.Insert(0, "begin ")
-            strSysComm.Append(";")
-            strSysComm.AppendFormat(" select {0}.currval into :{0} from dual; ", sequenceName)
-            strSysComm.Append("  end;")
+            commandText.Insert(0, "begin ")
+            commandText.Append(";")
+            commandText.AppendFormat(" select {0}.currval into :{0} from dual; ", sequenceName)
+            commandText.Append("  end;")
         End If
         columnList = Nothing
         valueList = Nothing
         If db.GetType().Name = "SqlDatabase" AndAlso hasAutoIncrement Then
-            strSysComm.Append(" select scope_identity()")
+            commandText.Append(" select scope_identity()")
         End If
         'Retrieve table access command 
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
         If Not String.IsNullOrEmpty(sequenceName) Then
             db.AddOutParameter(command, db.BuildParameterName(sequenceName), DbType.Decimal, 0)
         End If
@@ -249,28 +249,28 @@ Public Class AdDataAccessComponent
         valueList.Remove(valueList.Length - 1, 1)
 
         'build sql command.
-        Dim strSysComm As New StringBuilder
-        strSysComm.AppendFormat("insert into {0}(", QuoteName(options.Entity.GetType().Name, db))
-        strSysComm.Append(columnList.ToString())
-        strSysComm.Append(") values(")
-        strSysComm.Append(valueList.ToString())
-        strSysComm.Append(")")
+        Dim commandText As New StringBuilder
+        commandText.AppendFormat("insert into {0}(", QuoteName(options.Entity.GetType().Name, db))
+        commandText.Append(columnList.ToString())
+        commandText.Append(") values(")
+        commandText.Append(valueList.ToString())
+        commandText.Append(")")
 
 
         If Not String.IsNullOrEmpty(sequenceName) Then
-            strSysComm.Insert(0, "begin ")
-            strSysComm.Append(";")
-            strSysComm.AppendFormat(" select {0}.currval into :{0} from dual; ", sequenceName)
-            strSysComm.Append("  end;")
+            commandText.Insert(0, "begin ")
+            commandText.Append(";")
+            commandText.AppendFormat(" select {0}.currval into :{0} from dual; ", sequenceName)
+            commandText.Append("  end;")
         End If
         columnList = Nothing
         valueList = Nothing
         If db.GetType().Name = "SqlDatabase" AndAlso hasAutoIncrement Then
-            strSysComm.Append(" select scope_identity()")
+            commandText.Append(" select scope_identity()")
         End If
         'Retrieve table access command 
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
         If Not String.IsNullOrEmpty(sequenceName) Then
             db.AddOutParameter(command, db.BuildParameterName(sequenceName), DbType.Decimal, 0)
         End If
@@ -339,7 +339,7 @@ Public Class AdDataAccessComponent
         Dim db As Database = CreateDatabase(connectionInfo)
 
         'build update sql command
-        Dim strSysComm As New StringBuilder
+        Dim commandText As New StringBuilder
 
         'get columns information of entity.
         Dim propertyInfos As PropertyInfo() = entity.GetType().GetProperties()
@@ -360,25 +360,25 @@ Public Class AdDataAccessComponent
             End If
             value = propertyInfo.GetValue(entity, Nothing)
             If value IsNot Nothing Then
-                If Not String.IsNullOrEmpty(strSysComm.ToString()) Then
-                    strSysComm.Append(", ")
+                If Not String.IsNullOrEmpty(commandText.ToString()) Then
+                    commandText.Append(", ")
                 End If
-                strSysComm.AppendFormat("{0} = {1}", QuoteName(propertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(propertyInfo.Name), db))
+                commandText.AppendFormat("{0} = {1}", QuoteName(propertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(propertyInfo.Name), db))
             End If
 
         Next
         'every column left alone: there is nothing to update.
-        If strSysComm.Length = 0 Then Return 0
+        If commandText.Length = 0 Then Return 0
 
         If String.IsNullOrEmpty(criteria) Then
-            strSysComm.AppendFormat("  where {0} = {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
+            commandText.AppendFormat("  where {0} = {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
         Else
-            strSysComm.AppendFormat(" where {0}", criteria)
+            commandText.AppendFormat(" where {0}", criteria)
         End If
-        strSysComm.Insert(0, String.Format("update {0} set ", QuoteName(entity.GetType().Name, db)))
+        commandText.Insert(0, String.Format("update {0} set ", QuoteName(entity.GetType().Name, db)))
 
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
 
         For Each propertyInfo As PropertyInfo In propertyInfos
             columnInfoAttribute = propertyInfo.GetCustomAttributes(True)(0)
@@ -419,7 +419,7 @@ Public Class AdDataAccessComponent
         Dim db As Database = CreateDatabase(options.ConnectionInfo)
 
         'build update sql command
-        Dim strSysComm As New StringBuilder
+        Dim commandText As New StringBuilder
 
         'get columns information of entity.
         Dim propertyInfos As PropertyInfo() = options.Entity.GetType().GetProperties()
@@ -440,25 +440,25 @@ Public Class AdDataAccessComponent
             End If
             value = propertyInfo.GetValue(options.Entity, Nothing)
             If value IsNot Nothing Then
-                If Not String.IsNullOrEmpty(strSysComm.ToString()) Then
-                    strSysComm.Append(", ")
+                If Not String.IsNullOrEmpty(commandText.ToString()) Then
+                    commandText.Append(", ")
                 End If
-                strSysComm.AppendFormat("{0} = {1}", QuoteName(propertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(propertyInfo.Name), db))
+                commandText.AppendFormat("{0} = {1}", QuoteName(propertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(propertyInfo.Name), db))
             End If
 
         Next
         'every column left alone: there is nothing to update.
-        If strSysComm.Length = 0 Then Return 0
+        If commandText.Length = 0 Then Return 0
 
         If String.IsNullOrEmpty(options.Criteria) Then
-            strSysComm.AppendFormat("  where {0} = {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
+            commandText.AppendFormat("  where {0} = {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
         Else
-            strSysComm.AppendFormat(" where {0}", options.Criteria)
+            commandText.AppendFormat(" where {0}", options.Criteria)
         End If
-        strSysComm.Insert(0, String.Format("update {0} set ", QuoteName(options.Entity.GetType().Name, db)))
+        commandText.Insert(0, String.Format("update {0} set ", QuoteName(options.Entity.GetType().Name, db)))
 
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
 
         For Each propertyInfo As PropertyInfo In propertyInfos
             columnInfoAttribute = propertyInfo.GetCustomAttributes(True)(0)
@@ -526,17 +526,17 @@ Public Class AdDataAccessComponent
             End If
         Next
 
-        Dim strSysComm As New StringBuilder
-        strSysComm.AppendFormat("delete from {0}", QuoteName(entity.GetType().Name, db))
+        Dim commandText As New StringBuilder
+        commandText.AppendFormat("delete from {0}", QuoteName(entity.GetType().Name, db))
         If String.IsNullOrEmpty(criteria) Then
-            strSysComm.AppendFormat(" where {0} =  {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
+            commandText.AppendFormat(" where {0} =  {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
         Else
-            strSysComm.AppendFormat(" where {0}", criteria)
+            commandText.AppendFormat(" where {0}", criteria)
         End If
 
         'Retrieve table access command
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
         If String.IsNullOrEmpty(criteria) Then
             db.AddInParameter(command, db.BuildParameterName(pkPropertyInfo.Name), pkAttributeInfo.DbType, pkPropertyInfo.GetValue(entity, Nothing))
         End If
@@ -569,17 +569,17 @@ Public Class AdDataAccessComponent
             End If
         Next
 
-        Dim strSysComm As New StringBuilder
-        strSysComm.AppendFormat("delete from {0}", QuoteName(options.Entity.GetType().Name, db))
+        Dim commandText As New StringBuilder
+        commandText.AppendFormat("delete from {0}", QuoteName(options.Entity.GetType().Name, db))
         If String.IsNullOrEmpty(options.Criteria) Then
-            strSysComm.AppendFormat(" where {0} =  {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
+            commandText.AppendFormat(" where {0} =  {1}", QuoteName(pkPropertyInfo.Name, db), ReBuildParamName(db.BuildParameterName(pkPropertyInfo.Name), db))
         Else
-            strSysComm.AppendFormat(" where {0}", options.Criteria)
+            commandText.AppendFormat(" where {0}", options.Criteria)
         End If
 
         'Retrieve table access command
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
         If String.IsNullOrEmpty(options.Criteria) Then
             db.AddInParameter(command, db.BuildParameterName(pkPropertyInfo.Name), pkAttributeInfo.DbType, pkPropertyInfo.GetValue(options.Entity, Nothing))
         End If
@@ -731,13 +731,13 @@ Public Class AdDataAccessComponent
         Dim db As Database = CreateDatabase(options.ConnectionInfo)
 
         'build sql command
-        Dim strSysComm As New StringBuilder
-        strSysComm.AppendFormat("select count(0) from {0}", QuoteName(options.EntityType.Name, db))
+        Dim commandText As New StringBuilder
+        commandText.AppendFormat("select count(0) from {0}", QuoteName(options.EntityType.Name, db))
         If Not String.IsNullOrEmpty(options.Criteria) Then
-            strSysComm.AppendFormat(" where {0}", options.Criteria)
+            commandText.AppendFormat(" where {0}", options.Criteria)
         End If
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
 
         'execute sql statement
         Try
@@ -772,13 +772,13 @@ Public Class AdDataAccessComponent
         Dim db As Database = CreateDatabase(options.ConnectionInfo)
 
         'build sql command
-        Dim strSysComm As New StringBuilder
-        strSysComm.AppendFormat("select max({0}) from {1}", QuoteName(options.ColumnName, db), QuoteName(options.EntityType.Name, db))
+        Dim commandText As New StringBuilder
+        commandText.AppendFormat("select max({0}) from {1}", QuoteName(options.ColumnName, db), QuoteName(options.EntityType.Name, db))
         If Not String.IsNullOrEmpty(options.Criteria) Then
-            strSysComm.AppendFormat(" where {0}", options.Criteria)
+            commandText.AppendFormat(" where {0}", options.Criteria)
         End If
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
 
         'execute sql statement
         Try
@@ -815,18 +815,18 @@ Public Class AdDataAccessComponent
         Return AdDataAccessComponent.Max(options)
     End Function
     Public Shared Function Min(ByVal options As AdDataAccessOptions) As Integer
-        Dim strSysComm As New StringBuilder
+        Dim commandText As New StringBuilder
 
         'create database
         Dim db As Database = CreateDatabase(options.ConnectionInfo)
 
         'build sql command
-        strSysComm.AppendFormat("select min({0}) from {1}", QuoteName(options.ColumnName, db), QuoteName(options.EntityType.Name, db))
+        commandText.AppendFormat("select min({0}) from {1}", QuoteName(options.ColumnName, db), QuoteName(options.EntityType.Name, db))
         If Not String.IsNullOrEmpty(options.Criteria) Then
-            strSysComm.AppendFormat(" where {0}", options.Criteria)
+            commandText.AppendFormat(" where {0}", options.Criteria)
         End If
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
 
         'execute sql statement
         Try
@@ -955,10 +955,10 @@ Public Class AdDataAccessComponent
         Dim db As Database = CreateDatabase(connectionInfo)
 
         'build sql command
-        Dim strSysComm As New StringBuilder
-        strSysComm.AppendFormat("truncate table {0}", QuoteName(entityType.Name, db))
+        Dim commandText As New StringBuilder
+        commandText.AppendFormat("truncate table {0}", QuoteName(entityType.Name, db))
         Dim command As DbCommand
-        command = db.GetSqlStringCommand(strSysComm.ToString())
+        command = db.GetSqlStringCommand(commandText.ToString())
         Try
             If transaction Is Nothing Then
                 Return db.ExecuteNonQuery(command)
@@ -968,7 +968,7 @@ Public Class AdDataAccessComponent
         Catch ex As System.Exception
             Throw ex
         Finally
-            strSysComm = Nothing
+            commandText = Nothing
         End Try
     End Function
 
