@@ -118,12 +118,12 @@ namespace Ad.JsonEx
 						// Step 4 : check for the last value of the count
 						if (j < dt.Columns.Count - 1)
 						{
-							JsonString.Append("\"" + EncodeJsonString(dt.Columns[j].ColumnName.ToString()) + "\":" + "\"" + EncodeJsonString(dt.Rows[i][j].ToString()) + "\",");
+							JsonString.Append("\"" + EncodeJsonString(dt.Columns[j].ColumnName) + "\":" + "\"" + EncodeJsonString(dt.Rows[i][j].ToString()) + "\",");
 						}
 						// If it is last value then stop iterating for count.
 						else if (j == dt.Columns.Count - 1)
 						{
-							JsonString.Append("\"" + EncodeJsonString(dt.Columns[j].ColumnName.ToString()) + "\":" + "\"" + EncodeJsonString(dt.Rows[i][j].ToString()) + "\"");
+							JsonString.Append("\"" + EncodeJsonString(dt.Columns[j].ColumnName) + "\":" + "\"" + EncodeJsonString(dt.Rows[i][j].ToString()) + "\"");
 						}
 					}
 

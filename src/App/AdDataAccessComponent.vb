@@ -38,11 +38,8 @@ Public Class AdDataAccessComponent
     Public Shared Function Execute(ByVal transaction As DbTransaction, ByVal storedProcedureName As String, _
                       ByVal values As Dictionary(Of String, Object), ByVal connectionInfo As AdConnectionInfo) As DataSet
         Try
-            Dim dataSet As DataSet
             Dim options As New AdDataAccessOptions(storedProcedureName, values, connectionInfo, transaction, Pelravia.Practices.EnterpriseLibrary.Data.ConfigManager.CommandTimeOut)
-            dataSet = AdDataAccessComponent.Execute(options)
-            options = Nothing
-            Return dataSet
+            Return AdDataAccessComponent.Execute(options)
         Catch ex As System.Exception
             Throw ex
         Finally
@@ -166,8 +163,6 @@ Public Class AdDataAccessComponent
             commandText.AppendFormat(" select {0}.currval into :{0} from dual; ", sequenceName)
             commandText.Append("  end;")
         End If
-        columnList = Nothing
-        valueList = Nothing
         If db.GetType().Name = "SqlDatabase" AndAlso hasAutoIncrement Then
             commandText.Append(" select scope_identity()")
         End If
@@ -263,8 +258,6 @@ Public Class AdDataAccessComponent
             commandText.AppendFormat(" select {0}.currval into :{0} from dual; ", sequenceName)
             commandText.Append("  end;")
         End If
-        columnList = Nothing
-        valueList = Nothing
         If db.GetType().Name = "SqlDatabase" AndAlso hasAutoIncrement Then
             commandText.Append(" select scope_identity()")
         End If
@@ -866,13 +859,11 @@ Public Class AdDataAccessComponent
         'get columns information of entity.
         Dim propertyInfos As PropertyInfo() = options.EntityType.GetProperties()
         Dim pkPropertyInfo As PropertyInfo = Nothing
-        Dim pkAttributeInfo As AdDbColumnInfoAttribute = Nothing
         Dim columnInfoAttribute As AdDbColumnInfoAttribute
         For Each propertyInfo As PropertyInfo In propertyInfos
             columnInfoAttribute = propertyInfo.GetCustomAttributes(True)(0)
             If columnInfoAttribute.IsPrimaryKey Then
                 pkPropertyInfo = propertyInfo
-                pkAttributeInfo = columnInfoAttribute
                 Exit For
             End If
         Next
@@ -897,28 +888,15 @@ Public Class AdDataAccessComponent
     End Function
     Public Shared Function ToListOfEntity(ByVal entityType As Type, ByVal dt As DataTable) As Object
         Dim dr As DataRow
-        Dim list As System.Type
-        list = AdDataAccessComponent.CreateGeneric(GetType(List(Of )), entityType).GetType()
-        Dim entity As Object
-        Dim listOfEntity As Object
-        listOfEntity = Activator.CreateInstance(list)
+        Dim listOfEntity As Object = AdDataAccessComponent.CreateGeneric(GetType(List(Of )), entityType)
         'if no record is found. return empty list of entity.
         If dt.Rows.Count = 0 Then
             Return listOfEntity
         End If
-        entity = Activator.CreateInstance(entityType)
-        'get propertyinfos
-        Dim propertyInfos As PropertyInfo() = entityType.GetProperties()
         For index As Integer = 0 To dt.Rows.Count - 1 Step 1
             dr = dt.Rows(index)
-            entity = Activator.CreateInstance(entityType)
             listOfEntity.Add(AdDataAccessComponent.ToEntity(entityType, dr))
-            entity = Nothing
         Next
-        entity = Nothing
-
-        propertyInfos = Nothing
-
 
         Return listOfEntity
     End Function
@@ -934,11 +912,9 @@ Public Class AdDataAccessComponent
             If dr(propertyInfos(index).Name) Is DBNull.Value Then
                 propertyInfos(index).SetValue(entity, Nothing, Nothing)
             Else
-                Dim _value As Object = GetValue(dr(propertyInfos(index).Name), attributeInfo.DataType.FullName)
-                propertyInfos(index).SetValue(entity, _value, Nothing)
+                propertyInfos(index).SetValue(entity, GetValue(dr(propertyInfos(index).Name), attributeInfo.DataType.FullName), Nothing)
             End If
         Next
-        propertyInfos = Nothing
         Return entity
     End Function
     Public Shared Function Truncate(ByVal entityType As Type) As Integer
@@ -967,8 +943,6 @@ Public Class AdDataAccessComponent
             End If
         Catch ex As System.Exception
             Throw ex
-        Finally
-            commandText = Nothing
         End Try
     End Function
 
@@ -1058,8 +1032,6 @@ Public Class AdDataAccessComponent
             Next
             dt.Rows.Add(dr)
         Next
-        dr = Nothing
-        propertyInfos = Nothing
 
         Return dt
     End Function
